@@ -218,8 +218,10 @@ Public Class cls_Scheda
         Next
     End Sub
 
-    ' muove lo stato dell'automazione come dice il comando e conta le manovre
+    ' muove lo stato dell'automazione come dice il comando e conta le manovre: ogni apertura o
+    ' chiusura che cambia lo stato
     Private Function ComandoRemoto(byCodice As Byte) As Boolean
+        Dim byPrima As Byte = byStato
         Select Case byCodice
             Case &H20, &H26 ' OPEN, START
                 byStato = STATO_APERTA
@@ -238,7 +240,7 @@ Public Class cls_Scheda
             Case Else
                 Return False
         End Select
-        If byStato = STATO_APERTA OrElse byStato = STATO_CHIUSA OrElse byStato = STATO_APERTA_PEDONALE Then
+        If byStato <> byPrima AndAlso (byStato = STATO_APERTA OrElse byStato = STATO_CHIUSA OrElse byStato = STATO_APERTA_PEDONALE) Then
             iManovre = (iManovre + 1) And &HFFFF
         End If
         Return True
