@@ -654,6 +654,7 @@ Public Class cls_TAUCOMM
 
 
                 Loop While bOutDoWhile
+                tmrTimeout.Stop()
 
 
                 'riabilita per uscita dal do while esterno
@@ -967,6 +968,7 @@ Public Class cls_TAUCOMM
                         bOutDoWhile = False
                     End If
                 Loop While bOutDoWhile
+                tmrTimeout.Stop()
 
                 iTentativi = iTentativi - 1
 
@@ -1089,7 +1091,7 @@ Public Class cls_TAUCOMM
 
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
 
             ReadFlash = OK
             lAddress = MakeInteger(bTemp, 0)
@@ -1122,7 +1124,7 @@ Public Class cls_TAUCOMM
         Dim byLo As Byte
         Dim byHi As Byte
 
-        Messaggio.iLunghezza = 9
+        Messaggio.iLunghezza = 10
         ReDim Messaggio.Buffer(Messaggio.iLunghezza)
         Messaggio.Buffer(0) = STX
         Messaggio.Buffer(1) = CMD_WRITE_RAM
@@ -1165,7 +1167,7 @@ Public Class cls_TAUCOMM
 
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
 
             ReadRam = OK
             byParameter = bTemp(0) * 16 + bTemp(1)
@@ -1244,7 +1246,7 @@ Public Class cls_TAUCOMM
 
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
 
             ReadEEprom = OK
             lAddress = MakeInteger(bTemp, 0)
@@ -1360,7 +1362,7 @@ Public Class cls_TAUCOMM
 
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, byBuffer) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, byBuffer) Then
 
             j = 0
 
@@ -1470,7 +1472,7 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
 
             byStato = bTemp(0)
             RemoteStatus = OK
@@ -1549,7 +1551,7 @@ Public Class cls_TAUCOMM
             Messaggio.Buffer(3) = ETX
             Calcola_CRC()
 
-            If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza + 1, bTemp) Then
+            If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza + 1, bTemp) Then
 
                 lParameter = MakeInteger(bTemp, 0)
                 ReadParameter = OK
@@ -1612,7 +1614,7 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
             lTemp = MakeInteger(bTemp, 4)
             iSeriale = lTemp * &H10000 + MakeInteger(bTemp, 0)
             iPin1 = MakeInteger(bTemp, 8)
@@ -1656,7 +1658,7 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
 
-        If OK = LetturaCom(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
+        If OK = Lettura(TIMEOUT_LETTURA, Messaggio.iLunghezza, bTemp) Then
 
             byAlimentazione = bTemp(0) * &H10S + bTemp(1)
             byAllarme = bTemp(2) * &H10S + bTemp(3)
