@@ -7,6 +7,7 @@ if ! dpkg -s $PACCHETTI >/dev/null 2>&1; then
     apt-get update
     apt-get install -y --no-install-recommends $PACCHETTI
 fi
+gcc -shared -fPIC -o stubs/ptyshim.so stubs/ptyshim.c -ldl
 dotnet build tests -c Release
-xvfb-run -a mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe \
+xvfb-run -a env LD_PRELOAD="$PWD/stubs/ptyshim.so" mono ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe \
     tests/bin/Release/net48/GalreNia.Tests.dll
