@@ -42,8 +42,13 @@ Public Class frmMain
 
     ' connessione
 
+    ' un numero apre "com" & numero, altrimenti il nome (o il percorso) scritto
     Private Sub btnApri_Click(sender As Object, e As EventArgs) Handles btnApri.Click
-        Esito("Open " & cmbPorte.Text, Comm.Open(cmbPorte.Text, CInt(txtBaud.Text)) = 255)
+        If IsNumeric(cmbPorte.Text) Then
+            Esito("Open com" & cmbPorte.Text, Comm.Open(CInt(cmbPorte.Text), CInt(txtBaud.Text)) = 255)
+        Else
+            Esito("Open " & cmbPorte.Text, Comm.Open(cmbPorte.Text, CInt(txtBaud.Text)) = 255)
+        End If
     End Sub
 
     Private Sub btnApriRete_Click(sender As Object, e As EventArgs) Handles btnApriRete.Click

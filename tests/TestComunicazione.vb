@@ -161,7 +161,7 @@ Public Class TestComunicazione
         Assert.Equal(NOTOK, comm.ReadParameter(-1, lLetto))
         Assert.Equal(cls_Collegamento.ERROR_WRONG_PARAMETER, cls_TAUCOMM.iLastError)
         Assert.Equal(NOTOK, comm.ReadExtEEprom(0, byLetti, 224))
-        Assert.Equal(0, CInt(comm.Open("/dev/nessuna_porta_galrenia", 9600)))
+        Assert.Equal(0, CInt(comm.Open(99, 9600)))
         Assert.Equal(cls_Collegamento.ERROR_OPEN_PORT, cls_TAUCOMM.iLastError)
     End Sub
 
