@@ -3,9 +3,6 @@
 ' (My.Settings) vengono salvate all'uscita.
 '------------------------------------------------------------------------------
 
-Option Strict On
-Option Explicit On
-
 Namespace My
 
     Partial Friend Class MyApplication

@@ -2,9 +2,6 @@
 ' Impostazioni dell'applicazione (Settings.settings): l'ultimo indirizzo IP usato.
 '------------------------------------------------------------------------------
 
-Option Strict On
-Option Explicit On
-
 Namespace My
 
     <Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(),
