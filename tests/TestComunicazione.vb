@@ -12,12 +12,13 @@ Public Class TestComunicazione
     End Sub
 
     <Fact>
-    Public Sub Rete_ScritturaLetturaChiusura()
+    Public Sub Rete_ParametriEChiusura()
+        ' job 5 e 7: un parametro scritto e riletto in rete, poi Close invia "+++"
         Dim lLetto As Int64
         Dim collegamento As New cls_Collegamento
-        Assert.Equal(OK, collegamento.Comm.WriteParameter(3, &H1234))
-        Assert.Equal(OK, collegamento.Comm.ReadParameter(3, lLetto))
-        Assert.Equal(&H1234L, lLetto)
+        Assert.Equal(OK, collegamento.Comm.WriteParameter(16, &HBEEF))
+        Assert.Equal(OK, collegamento.Comm.ReadParameter(16, lLetto))
+        Assert.Equal(&HBEEFL, lLetto)
 
         collegamento.Comm.Close()
         Dim dtLimite As Date = Now.AddSeconds(5)
@@ -37,16 +38,6 @@ Public Class TestComunicazione
         Using collegamento As New cls_Collegamento
             Assert.Equal(OK, collegamento.Comm.Enable())
             Assert.Equal(OK, collegamento.Comm.Disable())
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub Parametri()
-        Dim lLetto As Int64
-        Using collegamento As New cls_Collegamento
-            Assert.Equal(OK, collegamento.Comm.WriteParameter(16, &HBEEF))
-            Assert.Equal(OK, collegamento.Comm.ReadParameter(16, lLetto))
-            Assert.Equal(&HBEEFL, lLetto)
         End Using
     End Sub
 
