@@ -38,9 +38,8 @@ Module Module1
 
             sValodaXml = ""
             iCnt = 0
-            ' The result is 1 if no Firma element appears, 2 if the last Firma differs from the
-            ' expected string, and 0 if it matches. An exception keeps whatever value was set so
-            ' far.
+            ' The result is 1 if no Firma element appears or the parse fails, 2 if the last Firma
+            ' differs from the expected string, and 0 if it matches.
             Read_DataFile = 1
 
             ' Each text node is routed by the name of the element opened most recently, so text
@@ -215,7 +214,7 @@ Module Module1
                                 Next
 
                             Case "Out"
-                                Dim byIndice As Byte
+                                Dim byIndice As Integer
                                 byIndice = 0
                                 sValue = reader.Value
                                 ' Layout: letter, one value, count Ntb, then Ntb values.
@@ -242,10 +241,12 @@ Module Module1
             ' This is the index of the last byte written, not a length. For example, 20 bytes give
             ' 19, and an empty file gives -1.
             iDatiInUso = iCnt - 1
-            reader.Close()
 
         Catch e As Exception
             MsgBox("errore su" & sFileName & vbCrLf & e.Message)
+            Read_DataFile = 1
+        Finally
+            If Not reader Is Nothing Then reader.Close()
         End Try
 
 
@@ -315,6 +316,8 @@ Module Module1
         Catch e As Exception
             MsgBox("errore su " & sNomeFile & vbCrLf & e.Message)
             Read_Firmware_File = 1
+        Finally
+            If Not reader Is Nothing Then reader.Close()
         End Try
 
         ' Set outside the Try, so after a failure it still counts the lines read before it.

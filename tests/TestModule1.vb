@@ -38,6 +38,8 @@ Public Class TestModule1
         Using chiudi As New cls_ChiudiMessaggi
             Assert.Equal(1, Module1.Read_DataFile(Path.Combine(Path.GetTempPath(), "nessun_file_galrenia.xml")))
             Assert.True(chiudi.iChiusi > 0)
+            ' un valore fuori da 0..255 dopo una firma giusta: la lettura fallisce
+            Assert.Equal(1, Module1.Read_DataFile(ScriviFile("<Dati><Firma>LANTAFEN</Firma><Versione>300,1</Versione></Dati>")))
         End Using
     End Sub
 
@@ -54,6 +56,15 @@ Public Class TestModule1
     End Sub
 
     <Fact>
+    Public Sub FileDati_OutSenzaValori()
+        Using New cls_ChiudiMessaggi
+            Assert.Equal(0, Module1.Read_DataFile(ScriviFile("<Dati><Firma>LANTAFEN</Firma><Out>U,4,0</Out><Tabelle>9</Tabelle></Dati>")))
+        End Using
+        Assert.Equal(New Byte() {AscW("U"), 4, 0, 9}, Module1.byDataBuffer.Take(4).ToArray())
+        Assert.Equal(3, Module1.iDatiInUso)
+    End Sub
+
+    <Fact>
     Public Sub FileFirmware()
         Dim sNome = ScriviFile("<Firmware Vers_major=""2"" Vers_minor=""5"" Vers_release=""11"">" &
                                "<Bin>:10000000AB</Bin><Bin>:00000001FF</Bin><Bin>:0400</Bin></Firmware>")
@@ -65,6 +76,9 @@ Public Class TestModule1
         Assert.Equal(3L, Module1.tFirmware.lLinee)
         Assert.Equal(":10000000AB" & vbCr, Module1.tFirmware.tLineaHEX(0).sBuffer)
         Assert.Equal(":0400" & vbCr, Module1.tFirmware.tLineaHEX(2).sBuffer)
+        ' il file non resta aperto
+        Using New FileStream(sNome, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
     End Sub
 
     <Fact>
