@@ -72,6 +72,9 @@ Public Class cls_TAUCOMM
     Private Const TIMEOUT_15_SECONDI As Int32 = 15000
     Private Const TIMEOUT_30_SECONDI As Int32 = 300000
     Private Const MAX_TENTATIVI As Int32 = 5
+    ' buffer di ricezione: basta per la risposta più lunga, ReadExtEEprom di 223 byte
+    ' (STX, 6 cifre di indirizzo, 2 cifre per byte, ETX, CRC: 455 byte)
+    Private Const DIM_BUFFER_RICEZIONE As Int32 = 455
     Private Const ERROR_WRONG_PARAMETER As Int32 = 2
     Private Const ERROR_TIMEOUT As Int32 = 3
     Private Const ERROR_NAK_RECEIVED As Int32 = 4
@@ -331,6 +334,10 @@ Public Class cls_TAUCOMM
 
     Public Function OpenNet(ByVal sIPAddress As String, ByVal iPorta As Int32) As Byte
 
+        ' toglie i gestori di un OpenNet precedente, così ognuno è collegato una volta sola
+        RemoveHandler tmrTimeout.Elapsed, AddressOf On_TmrTimeout_Event
+        RemoveHandler tmrConnections.Elapsed, AddressOf On_TmrConnections_Event
+        RemoveHandler tmrData.Elapsed, AddressOf On_TmrData_Event
         AddHandler tmrTimeout.Elapsed, AddressOf On_TmrTimeout_Event
         AddHandler tmrConnections.Elapsed, AddressOf On_TmrConnections_Event
         AddHandler tmrData.Elapsed, AddressOf On_TmrData_Event
@@ -343,13 +350,14 @@ Public Class cls_TAUCOMM
         bConnect2Net = False
 
         Dim addr As IPAddress
-        If Not IPAddress.TryParse(My.Settings.LastIPAddress, addr) Then
+        If Not IPAddress.TryParse(sIPAddress, addr) Then
             iLastError = ERROR_IP_ADDRESS
             Return 0
         End If
 
         Try
 
+            If Not Listener Is Nothing Then Listener.Stop()
             Listener = New TcpListener(addr, iPorta)
             Listener.Start()
             tmrConnections.Interval = TIMEOUT_LETTURA
@@ -376,6 +384,8 @@ Public Class cls_TAUCOMM
                 NetStream.Write(OutStream, 0, OutStream.Length)
 
                 Listener.Stop()
+                tmrData.Stop()
+                Client.Close()
 
             Catch ex As Exception
 
@@ -417,7 +427,7 @@ Public Class cls_TAUCOMM
     ' calcola il crc del buffer di trasmissione
     Private Sub Calcola_CRC()
 
-        Dim byIndice As Byte
+        Dim byIndice As Int32
         Dim byStato As Byte
         Dim byCRC As Byte
 
@@ -707,7 +717,7 @@ Public Class cls_TAUCOMM
         Dim iByteLetto As Int32
         Dim bOutDoWhile As Boolean
         Dim byDatoLetto As Byte
-        Dim byBuff(CMD_ENABLE) As Byte
+        Dim byBuff(DIM_BUFFER_RICEZIONE) As Byte
 
         ' disabilita l'handler per il trattamento dei dati 
         ' sulla seriale, gestisco in modo sincrono la lettura/scrittura
@@ -800,7 +810,7 @@ Public Class cls_TAUCOMM
 
                             ' incrementa l'indice
                             i = i + 1
-                            If (i > CMD_ENABLE) Then
+                            If (i > DIM_BUFFER_RICEZIONE) Then
 
                                 ' errore di buffer overflow
                                 iLastError = ERROR_BUFF_OVERFLOW
@@ -820,6 +830,7 @@ Public Class cls_TAUCOMM
                     Catch ex As Exception
 
                         iLastError = ERROR_READ_METODE
+                        bOutDoWhile = False
 
                     End Try
 
@@ -849,7 +860,7 @@ Public Class cls_TAUCOMM
         Dim iByteLetto As Int32
         Dim bOutDoWhile As Boolean
         Dim bOutBuffer As Boolean
-        Dim byBuff(CMD_ENABLE) As Byte
+        Dim byBuff(DIM_BUFFER_RICEZIONE) As Byte
         Dim byIndex As Int32
 
         iLastError = 0L
@@ -944,7 +955,7 @@ Public Class cls_TAUCOMM
                                 ' incrementa l'indice
                                 i = i + 1
 
-                                If (i > CMD_ENABLE) Then
+                                If (i > DIM_BUFFER_RICEZIONE) Then
 
                                     ' errore di buffer overflow
                                     bOutBuffer = False
@@ -1634,7 +1645,6 @@ Public Class cls_TAUCOMM
             End If
 
             iDipswitch = MakeInteger(bTemp, 24)
-            iPin1 = &H0
             ReadRadioData = OK
 
         Else

@@ -77,11 +77,12 @@ Public Class TestComunicazione
 
     <Fact>
     Public Sub EEpromEstesa()
-        Dim byScritti As Byte() = {9, 8, 7, 6, 5}
-        Dim byLetti(4) As Byte
+        ' 223 byte, quanti ne permette il comando
+        Dim byScritti As Byte() = Enumerable.Range(1, 223).Select(Function(i) CByte(i)).ToArray()
+        Dim byLetti(222) As Byte
         Using collegamento As New cls_Collegamento
-            Assert.Equal(OK, collegamento.Comm.WriteExtEEprom(&H12345, byScritti, 5))
-            Assert.Equal(OK, collegamento.Comm.ReadExtEEprom(&H12345, byLetti, 5))
+            Assert.Equal(OK, collegamento.Comm.WriteExtEEprom(&H12345, byScritti, 223))
+            Assert.Equal(OK, collegamento.Comm.ReadExtEEprom(&H12345, byLetti, 223))
             Assert.Equal(byScritti, byLetti)
         End Using
     End Sub
@@ -103,6 +104,7 @@ Public Class TestComunicazione
             Assert.Equal(OK, collegamento.Comm.SubstituteRadioControl())
             Assert.Equal(OK, collegamento.Comm.ReadRadioData())
             Assert.Equal(74565, collegamento.Comm.iSeriale)
+            Assert.Equal(4321, collegamento.Comm.iPin1)
             Assert.Equal(4660, collegamento.Comm.iPin2)
             Assert.Equal(300, collegamento.Comm.iContatore)
             Assert.Equal(5, collegamento.Comm.byTasto)

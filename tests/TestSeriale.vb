@@ -3,6 +3,9 @@
 ' LD_PRELOAD=stubs/ptyshim.so, che run-tests.sh imposta.
 Public Class TestSeriale
 
+    ' socat, che tiene la coppia di pseudo-terminali della prova in corso
+    Private socat As Process
+
     ' apre la coppia di pseudo-terminali, fa rispondere fRisposta sul capo della scheda e passa a
     ' prova il capo del programma
     Private Sub ConScheda(fRisposta As Func(Of Byte, Byte()), prova As Action(Of String))
@@ -10,7 +13,8 @@ Public Class TestSeriale
         Directory.CreateDirectory(sCartella)
         Dim sProgramma As String = Path.Combine(sCartella, "programma")
         Dim sScheda As String = Path.Combine(sCartella, "scheda")
-        Using socat As Process = Process.Start("socat", "PTY,raw,echo=0,link=" & sProgramma & " PTY,raw,echo=0,link=" & sScheda)
+        socat = Process.Start("socat", "PTY,raw,echo=0,link=" & sProgramma & " PTY,raw,echo=0,link=" & sScheda)
+        Using socat
             Try
                 Dim dtLimite As Date = Now.AddSeconds(5)
                 Do Until (File.Exists(sProgramma) AndAlso File.Exists(sScheda)) OrElse Now > dtLimite
@@ -22,7 +26,7 @@ Public Class TestSeriale
                     prova(sProgramma)
                 End Using
             Finally
-                socat.Kill()
+                If Not socat.HasExited Then socat.Kill()
             End Try
         End Using
     End Sub
@@ -47,6 +51,22 @@ Public Class TestSeriale
         ' una scheda che risponde NAK a ogni quadro, poi una che non risponde
         ProvaErrore(Function(byDato) If(byDato = 3, New Byte() {&H15}, Nothing), cls_Collegamento.ERROR_NAK_RECEIVED)
         ProvaErrore(Function(byDato) Nothing, cls_Collegamento.ERROR_TIMEOUT)
+    End Sub
+
+    <Fact>
+    Public Sub Errori_PortaChiusaDuranteLaLettura()
+        ' la porta chiusa mentre il programma attende la risposta: la lettura finisce con un errore
+        Dim byStato As Byte
+        ConScheda(Function(byDato) Nothing,
+                  Sub(sPorta)
+                      Dim comm As New cls_TAUCOMM
+                      Assert.Equal(255, CInt(comm.Open(sPorta, 9600)))
+                      Dim lettura As Tasks.Task(Of Int32) = Tasks.Task.Run(Function() comm.RemoteStatus(byStato))
+                      Thread.Sleep(50)
+                      socat.Kill()
+                      Assert.True(lettura.Wait(5000))
+                      Assert.Equal(cls_TAUCOMM.NOTOK, lettura.Result)
+                  End Sub)
     End Sub
 
     Private Sub ProvaErrore(fRisposta As Func(Of Byte, Byte()), iAtteso As Int32)

@@ -11,7 +11,7 @@ Friend Class cls_Collegamento
     Private Shared iPortaSuccessiva As Int32 = 47310
 
     Public Comm As New cls_TAUCOMM
-    Public Scheda As New cls_Scheda({"seriale=74565", "pin2=4660", "contatore=300", "tasto=5", "tipo=1",
+    Public Scheda As New cls_Scheda({"seriale=74565", "pin1=4321", "pin2=4660", "contatore=300", "tasto=5", "tipo=1",
                                      "dipswitch=9", "alimentazione=24", "allarme=1", "allarme1=2", "allarme2=3"})
     ' quel che il programma ha inviato alla scheda
     Public lRicevuti As New List(Of Byte)
@@ -20,7 +20,8 @@ Friend Class cls_Collegamento
     Public Sub New(Optional fRisposta As Func(Of Byte, Byte()) = Nothing)
         If fRisposta Is Nothing Then fRisposta = AddressOf Scheda.Ricevi
         Dim iPorta As Int32 = Interlocked.Increment(iPortaSuccessiva)
-        Global.GalreNia.My.Settings.LastIPAddress = "127.0.0.1"
+        ' OpenNet ascolta sull'indirizzo che riceve, non su quello salvato
+        Global.GalreNia.My.Settings.LastIPAddress = ""
         Assert.Equal(255, CInt(Comm.OpenNet("127.0.0.1", iPorta)))
         Peer = New TcpClient("127.0.0.1", iPorta)
         AvviaScheda(Peer.GetStream(), Function(byDato)
