@@ -55,7 +55,8 @@ Public Class TestSeriale
 
     <Fact>
     Public Sub Errori_PortaChiusaDuranteLaLettura()
-        ' la porta chiusa mentre il programma attende la risposta: la lettura finisce con un errore
+        ' la porta che sparisce (socat chiuso) mentre il programma attende la risposta: la lettura
+        ' finisce con un errore
         Dim byStato As Byte
         ConScheda(Function(byDato) Nothing,
                   Sub(sPorta)
