@@ -23,12 +23,12 @@ Module Module1
     Public Function Read_DataFile(sFileName As String) As Integer
 
         Dim reader As System.Xml.XmlTextReader
-        Dim iCnt, o As Integer
-        Dim sValodaXml As String
+        Dim iCnt, iNrItem As Integer
+        Dim sNomeElemento As String
         Dim sValue As String
-        Dim Nt11, Ntb, val_Ta_tab As Integer
+        Dim iNrBit, iNrValoriOut, iNrElementi As Integer
         Dim byMatricola(3) As Byte
-        Dim as_1 As Integer
+        Dim iIndiceOutput As Integer
 
         Try
 
@@ -36,7 +36,7 @@ Module Module1
             ' With no resolver, external DTDs and entities are not fetched.
             reader.XmlResolver = Nothing
 
-            sValodaXml = ""
+            sNomeElemento = ""
             iCnt = 0
             ' The result is 1 if no Firma element appears or the parse fails, 2 if the last Firma
             ' differs from the expected string, and 0 if it matches.
@@ -48,10 +48,10 @@ Module Module1
 
                 Select Case reader.NodeType
                     Case Xml.XmlNodeType.Element
-                        sValodaXml = reader.Name
+                        sNomeElemento = reader.Name
 
                     Case Xml.XmlNodeType.Text
-                        Select Case sValodaXml
+                        Select Case sNomeElemento
                             Case "Firma"
                                 ' --------------------- FIRMA ------------------
                                 sValue = reader.Value
@@ -151,9 +151,9 @@ Module Module1
                             Case "NrElementi"
                                 sValue = reader.Value
                                 ' Restarts the Item count for the table that follows.
-                                o = 0
+                                iNrItem = 0
                                 byDataBuffer(iCnt) = CByte(Val(sValue))
-                                val_Ta_tab = byDataBuffer(iCnt)
+                                iNrElementi = byDataBuffer(iCnt)
                                 iCnt = iCnt + 1
 
                             Case "Item"
@@ -161,10 +161,10 @@ Module Module1
                                 byDataBuffer(iCnt + 0) = CByte(Val(sValue))
                                 sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                 byDataBuffer(iCnt + 1) = CByte(Val(sValue))
-                                o = o + 1
+                                iNrItem = iNrItem + 1
 
                                 ' Too many items only raise a message. The item is still written.
-                                If o > val_Ta_tab Then
+                                If iNrItem > iNrElementi Then
                                     MsgBox("Errore sul file dati")
                                 End If
                                 iCnt = iCnt + 2
@@ -174,12 +174,12 @@ Module Module1
                                 byDataBuffer(iCnt) = CByte(AscW(sValue(0)))
                                 sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                 byDataBuffer(iCnt + 1) = CByte(Val(sValue))
-                                Nt11 = byDataBuffer(iCnt + 1)
+                                iNrBit = byDataBuffer(iCnt + 1)
 
                                 ' Only the loop count is limited to 16. The buffer byte keeps the
                                 ' value as read.
-                                If Nt11 > 16 Then
-                                    Nt11 = 16
+                                If iNrBit > 16 Then
+                                    iNrBit = 16
                                 End If
                                 iCnt = iCnt + 2
 
@@ -187,10 +187,10 @@ Module Module1
                                 Dim byIndice As Byte
                                 byIndice = 0
                                 sValue = reader.Value
-                                ' All Nt11 values come from one Bit text, with Nt11 taken from the
+                                ' All iNrBit values come from one Bit text, with iNrBit taken from the
                                 ' last DipSwitch.
-                                If Nt11 <> 0 Then
-                                    For byIndice = 0 To Nt11 - 1
+                                If iNrBit <> 0 Then
+                                    For byIndice = 0 To iNrBit - 1
                                         byDataBuffer(iCnt) = CByte(Val(sValue))
                                         sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                         iCnt = iCnt + 1
@@ -207,28 +207,28 @@ Module Module1
                                 sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                 ' Layout: letter, count, then count values. A count of 0 writes
                                 ' just the 2 header bytes.
-                                For as_1 = 0 To byNrOut - 1
+                                For iIndiceOutput = 0 To byNrOut - 1
                                     byDataBuffer(iCnt) = CByte(Val(sValue))
                                     sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                     iCnt = iCnt + 1
                                 Next
 
                             Case "Out"
-                                Dim byIndice As Integer
-                                byIndice = 0
+                                Dim iIndice As Integer
+                                iIndice = 0
                                 sValue = reader.Value
-                                ' Layout: letter, one value, count Ntb, then Ntb values.
+                                ' Layout: letter, one value, count iNrValoriOut, then iNrValoriOut values.
                                 byDataBuffer(iCnt) = CByte(AscW(sValue(0)))
                                 sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                 iCnt = iCnt + 1
                                 byDataBuffer(iCnt) = CByte(Val(sValue))
                                 sValue = sValue.Substring(sValue.IndexOf(",") + 1)
-                                Ntb = CInt(Val(sValue))
+                                iNrValoriOut = CInt(Val(sValue))
                                 iCnt = iCnt + 1
-                                byDataBuffer(iCnt) = CByte(Ntb)
+                                byDataBuffer(iCnt) = CByte(iNrValoriOut)
                                 sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                 iCnt = iCnt + 1
-                                For byIndice = 0 To Ntb - 1
+                                For iIndice = 0 To iNrValoriOut - 1
                                     byDataBuffer(iCnt) = CByte(Val(sValue))
                                     sValue = sValue.Substring(sValue.IndexOf(",") + 1)
                                     iCnt = iCnt + 1
@@ -252,10 +252,9 @@ Module Module1
 
     End Function
     Public Function Read_Firmware_File(sNomeFile As String) As Integer
-        Dim sValue As String
 
         Dim reader As System.Xml.XmlTextReader
-        Dim sValoreXml As String
+        Dim sNomeElemento As String
         Dim lLinea As Long
 
         Read_Firmware_File = 0
@@ -269,12 +268,12 @@ Module Module1
 
             reader = New System.Xml.XmlTextReader(sNomeFile)
             reader.XmlResolver = Nothing
-            sValoreXml = ""
+            sNomeElemento = ""
             Do While (reader.Read())
 
                 Select Case reader.NodeType
                     Case Xml.XmlNodeType.Element
-                        sValoreXml = reader.Name
+                        sNomeElemento = reader.Name
                         If reader.HasAttributes Then
 
                             ' il metodo MoveToNextAttribute legge l'attributo
@@ -304,7 +303,7 @@ Module Module1
 
                     Case Xml.XmlNodeType.Text                        'The content of the element.
 
-                        If sValoreXml = "Bin" Then
+                        If sNomeElemento = "Bin" Then
                             tFirmware.tLineaHEX(lLinea).sBuffer = reader.Value
                             ' Every stored line ends with a carriage return.
                             tFirmware.tLineaHEX(lLinea).sBuffer += vbCr
