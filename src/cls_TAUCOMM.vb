@@ -435,7 +435,7 @@ Public Class cls_TAUCOMM
 
         For byIndice = 0 To (Messaggio.iLunghezza - 2)
 
-            byCRC = byCRC Xor CInt(Messaggio.Buffer(byIndice))
+            byCRC = byCRC Xor Messaggio.Buffer(byIndice)
 
             For byStato = 0 To 7
 
@@ -474,7 +474,7 @@ Public Class cls_TAUCOMM
             byCRC = byCRC Xor bBuffer(i)
 
             ' effetutua gli 8 cicli CRC
-            For byStato = 0 To 7L
+            For byStato = 0 To 7
 
                 If (byCRC And &H1S) Then
 
@@ -635,7 +635,7 @@ Public Class cls_TAUCOMM
                 tmrTimeout.Start()
                 bTimeout = False
                 byBufferNet = Nothing
-                iIndexNet = Nothing
+                iIndexNet = 0
                 bDataReady = False
                 bOutDoWhile = True
 
@@ -883,7 +883,7 @@ Public Class cls_TAUCOMM
                 tmrTimeout.Start()
                 bTimeout = False
                 byBufferNet = Nothing
-                iIndexNet = Nothing
+                iIndexNet = 0
                 bDataReady = False
 
                 byIndex = 0
@@ -1544,10 +1544,9 @@ Public Class cls_TAUCOMM
     '  1 per operazione completata
     Public Function ReadParameter(ByVal iIndice As Int32, ByRef lParameter As Int64) As Int32
 
-        Dim iLunghezza As Int32
         Dim bTemp(4) As Byte
 
-        If ((iIndice < 0) Or (iIndice > 16)) Then
+        If ((iIndice < 0) Or (iIndice > MAX_PARAMETERS)) Then
 
             iLastError = ERROR_WRONG_PARAMETER
             ReadParameter = NOTOK
@@ -1731,7 +1730,7 @@ Public Class cls_TAUCOMM
 
         Try
 
-            If ser_port.ReadByte = &H7S Then
+            If ser_port.ReadByte = BELL Then
 
                 RaiseEvent Data_RC_Ready(ser_port, EventArgs.Empty)
 
