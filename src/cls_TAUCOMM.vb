@@ -22,9 +22,9 @@ Public Class cls_TAUCOMM
     ' comando disabilitazione coppia seriale inviato
     Private Const CMD_DISABLE As Int32 = &H44S
     ' comando lettura parametro dalla ram
-    Private Const CMD_READ_PARAMAMETER As Int32 = &H50S
+    Private Const CMD_READ_PARAMETER As Int32 = &H50S
     ' comando scrittura parametro nella ram
-    Private Const CMD_WRITE_PARAMAMETER As Int32 = &H54S
+    Private Const CMD_WRITE_PARAMETER As Int32 = &H54S
     'Comando personalizzazione radiocomando
     Private Const CMD_PERSONALIZE_RP As Int32 = &H60S
     'Comando sostituzione radiocomando
@@ -70,7 +70,7 @@ Public Class cls_TAUCOMM
     Private Const TIMEOUT_LETTURA As Int32 = 100
     Private Const TIMEOUT_SCRITTURA_EEPROM As Int32 = 300
     Private Const TIMEOUT_15_SECONDI As Int32 = 15000
-    Private Const TIMEOUT_30_SECONDI As Int32 = 300000
+    Private Const TIMEOUT_300_SECONDI As Int32 = 300000
     Private Const MAX_TENTATIVI As Int32 = 5
     ' buffer di ricezione: basta per la risposta più lunga, ReadExtEEprom di 223 byte
     ' (STX, 6 cifre di indirizzo, 2 cifre per byte, ETX, CRC: 455 byte)
@@ -304,7 +304,7 @@ Public Class cls_TAUCOMM
             ComPort.Open()
             Open = 255
 
-            AddHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+            AddHandler ComPort.DataReceived, AddressOf DataReceivedHandler
 
         Catch ex As Exception
 
@@ -322,7 +322,7 @@ Public Class cls_TAUCOMM
             ComPort.Open()
             Open = 255
 
-            AddHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+            AddHandler ComPort.DataReceived, AddressOf DataReceivedHandler
 
         Catch ex As Exception
 
@@ -395,7 +395,7 @@ Public Class cls_TAUCOMM
         Else
             Try
 
-                RemoveHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+                RemoveHandler ComPort.DataReceived, AddressOf DataReceivedHandler
                 ComPort.Close()
 
             Catch ex As Exception
@@ -427,15 +427,15 @@ Public Class cls_TAUCOMM
     ' calcola il crc del buffer di trasmissione
     Private Sub Calcola_CRC()
 
-        Dim byIndice As Int32
+        Dim iIndice As Int32
         Dim byStato As Byte
         Dim byCRC As Byte
 
         byCRC = 0
 
-        For byIndice = 0 To (Messaggio.iLunghezza - 2)
+        For iIndice = 0 To (Messaggio.iLunghezza - 2)
 
-            byCRC = byCRC Xor Messaggio.Buffer(byIndice)
+            byCRC = byCRC Xor Messaggio.Buffer(iIndice)
 
             For byStato = 0 To 7
 
@@ -451,7 +451,7 @@ Public Class cls_TAUCOMM
 
             Next byStato
 
-        Next byIndice
+        Next iIndice
 
         Messaggio.Buffer(Messaggio.iLunghezza - 1) = byCRC
 
@@ -534,7 +534,7 @@ Public Class cls_TAUCOMM
 
         ' disabilita l'handler per il trattamento dei dati 
         ' sulla seriale, gestisco in modo sincrono la lettura/scrittura
-        RemoveHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+        RemoveHandler ComPort.DataReceived, AddressOf DataReceivedHandler
 
         Try
 
@@ -609,7 +609,7 @@ Public Class cls_TAUCOMM
         End Try
 
         ' riabilita la lettura dati asincrona
-        AddHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+        AddHandler ComPort.DataReceived, AddressOf DataReceivedHandler
 
     End Function
 
@@ -721,7 +721,7 @@ Public Class cls_TAUCOMM
 
         ' disabilita l'handler per il trattamento dei dati 
         ' sulla seriale, gestisco in modo sincrono la lettura/scrittura
-        RemoveHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+        RemoveHandler ComPort.DataReceived, AddressOf DataReceivedHandler
 
         iLastError = 0L
         LetturaCom = NOTOK
@@ -847,7 +847,7 @@ Public Class cls_TAUCOMM
         End Try
 
         ' ri abilita l'handler
-        AddHandler ComPort.DataReceived, AddressOf DataReceviedHandler
+        AddHandler ComPort.DataReceived, AddressOf DataReceivedHandler
 
     End Function
 
@@ -1056,11 +1056,11 @@ Public Class cls_TAUCOMM
 
         iIndice = 6
 
-        For iLunghezza As Int32 = 0 To 7
+        For iDato As Int32 = 0 To 7
 
-            Messaggio.Buffer(iIndice) = Int(bDati(iLunghezza) / 16) + OFFSET_DATI
+            Messaggio.Buffer(iIndice) = Int(bDati(iDato) / 16) + OFFSET_DATI
             iIndice = iIndice + 1
-            Messaggio.Buffer(iIndice) = (bDati(iLunghezza) And &HFS) + OFFSET_DATI
+            Messaggio.Buffer(iIndice) = (bDati(iDato) And &HFS) + OFFSET_DATI
             iIndice = iIndice + 1
 
         Next
@@ -1307,11 +1307,11 @@ Public Class cls_TAUCOMM
 
         iIndice = 6
 
-        For iLunghezza As Int32 = 0 To 7
+        For iDato As Int32 = 0 To 7
 
-            Messaggio.Buffer(iIndice) = Int(bDati(iLunghezza) / 16) + OFFSET_DATI
+            Messaggio.Buffer(iIndice) = Int(bDati(iDato) / 16) + OFFSET_DATI
             iIndice = iIndice + 1
-            Messaggio.Buffer(iIndice) = (bDati(iLunghezza) And &HFS) + OFFSET_DATI
+            Messaggio.Buffer(iIndice) = (bDati(iDato) And &HFS) + OFFSET_DATI
             iIndice = iIndice + 1
 
         Next
@@ -1519,7 +1519,7 @@ Public Class cls_TAUCOMM
             ReDim Messaggio.Buffer(Messaggio.iLunghezza)
             GetHiLoByte(lParameter, byLo, byHi)
             Messaggio.Buffer(0) = STX
-            Messaggio.Buffer(1) = CMD_WRITE_PARAMAMETER
+            Messaggio.Buffer(1) = CMD_WRITE_PARAMETER
             Messaggio.Buffer(2) = iIndice + OFFSET_DATI
 
             Messaggio.Buffer(3) = Int(byHi / 16) + OFFSET_DATI
@@ -1556,7 +1556,7 @@ Public Class cls_TAUCOMM
             Messaggio.iLunghezza = 5
             ReDim Messaggio.Buffer(Messaggio.iLunghezza)
             Messaggio.Buffer(0) = STX
-            Messaggio.Buffer(1) = CMD_READ_PARAMAMETER
+            Messaggio.Buffer(1) = CMD_READ_PARAMETER
             Messaggio.Buffer(2) = iIndice + OFFSET_DATI
             Messaggio.Buffer(3) = ETX
             Calcola_CRC()
@@ -1589,7 +1589,7 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(1) = CMD_PERSONALIZE_RP
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
-        PersonalizeRadioControl = Scrittura(TIMEOUT_30_SECONDI, Messaggio.iLunghezza)
+        PersonalizeRadioControl = Scrittura(TIMEOUT_300_SECONDI, Messaggio.iLunghezza)
 
     End Function
 
@@ -1606,7 +1606,7 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(1) = CMD_SUBSTITUTE_RP
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
-        SubstituteRadioControl = Scrittura(TIMEOUT_30_SECONDI, Messaggio.iLunghezza)
+        SubstituteRadioControl = Scrittura(TIMEOUT_300_SECONDI, Messaggio.iLunghezza)
 
     End Function
 
@@ -1702,7 +1702,7 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(1) = CMD_REFRESH_DATA
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
-        RefreshData = Scrittura(TIMEOUT_30_SECONDI, Messaggio.iLunghezza)
+        RefreshData = Scrittura(TIMEOUT_300_SECONDI, Messaggio.iLunghezza)
 
     End Function
 
@@ -1720,11 +1720,11 @@ Public Class cls_TAUCOMM
         Messaggio.Buffer(1) = CMD_ENABLE_BOOTLOADER
         Messaggio.Buffer(2) = ETX
         Calcola_CRC()
-        EnableBootLoader = Scrittura(TIMEOUT_30_SECONDI, Messaggio.iLunghezza)
+        EnableBootLoader = Scrittura(TIMEOUT_300_SECONDI, Messaggio.iLunghezza)
 
     End Function
 
-    Private Shared Sub DataReceviedHandler(ByVal sender As Object, ByVal e As SerialDataReceivedEventArgs)
+    Private Shared Sub DataReceivedHandler(ByVal sender As Object, ByVal e As SerialDataReceivedEventArgs)
 
         Dim ser_port As SerialPort = DirectCast(sender, SerialPort)
 
