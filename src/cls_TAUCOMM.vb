@@ -343,7 +343,8 @@ Public Class cls_TAUCOMM
         AddHandler tmrData.Elapsed, AddressOf On_TmrData_Event
 
         tmrConnections.Interval = TIMEOUT_LETTURA
-        tmrData.Interval = TIMEOUT_LETTURA
+        ' legge la rete più spesso di quanto si attende una risposta, così la si legge prima del timeout
+        tmrData.Interval = TIMEOUT_LETTURA \ 10
 
         tmrConnections.Enabled = False
         tmrData.Enabled = False
@@ -629,14 +630,14 @@ Public Class cls_TAUCOMM
 
             Do
 
+                byBufferNet = Nothing
+                iIndexNet = 0
+                bDataReady = False
                 NetStream.Write(Messaggio.Buffer, 0, iByte2Write)
 
                 ' ripristino condizioni di uscita
                 tmrTimeout.Start()
                 bTimeout = False
-                byBufferNet = Nothing
-                iIndexNet = 0
-                bDataReady = False
                 bOutDoWhile = True
 
                 Do
@@ -877,14 +878,14 @@ Public Class cls_TAUCOMM
                 ' inizializza le variabili di stato
                 bLeggiNext = False
                 bInizioInporto = False
+                byBufferNet = Nothing
+                iIndexNet = 0
+                bDataReady = False
                 NetStream.Write(Messaggio.Buffer, 0, iByte2Write)
 
                 ' attende la risposta
                 tmrTimeout.Start()
                 bTimeout = False
-                byBufferNet = Nothing
-                iIndexNet = 0
-                bDataReady = False
 
                 byIndex = 0
                 bOutBuffer = True
