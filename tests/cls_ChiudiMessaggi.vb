@@ -13,8 +13,9 @@ Friend Class cls_ChiudiMessaggi
     Private Sub Chiudi(stato As Object)
         Try
             For Each frm As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
+                ' conta prima di chiudere: il test legge iChiusi appena la finestra si chiude
                 Threading.Interlocked.Increment(iChiusi)
+                frm.BeginInvoke(New MethodInvoker(AddressOf frm.Close))
             Next
         Catch ex As Exception
         End Try
