@@ -22,13 +22,25 @@ Public Class TestSeriale
                 Loop
                 Using porta As New IO.Ports.SerialPort(sScheda, 9600)
                     porta.Open()
-                    cls_Collegamento.AvviaScheda(porta.BaseStream, fRisposta)
-                    prova(sProgramma)
+                    Dim thrScheda As Thread = cls_Collegamento.AvviaScheda(porta.BaseStream, fRisposta)
+                    Try
+                        prova(sProgramma)
+                    Finally
+                        ' la porta della scheda si chiude dopo il suo thread: Mono ne dà il numero (fd)
+                        ' al file aperto dopo, e una lettura rimasta in attesa leggerebbe quello
+                        ChiudiSocat()
+                        Assert.True(thrScheda.Join(5000))
+                    End Try
                 End Using
             Finally
-                If Not socat.HasExited Then socat.Kill()
+                ChiudiSocat()
             End Try
         End Using
+    End Sub
+
+    Private Sub ChiudiSocat()
+        If Not socat.HasExited Then socat.Kill()
+        socat.WaitForExit()
     End Sub
 
     <Fact>
@@ -64,7 +76,7 @@ Public Class TestSeriale
                       Assert.Equal(255, CInt(comm.Open(sPorta, 9600)))
                       Dim lettura As Tasks.Task(Of Int32) = Tasks.Task.Run(Function() comm.RemoteStatus(byStato))
                       Thread.Sleep(50)
-                      socat.Kill()
+                      ChiudiSocat()
                       Assert.True(lettura.Wait(5000))
                       Assert.Equal(cls_TAUCOMM.NOTOK, lettura.Result)
                   End Sub)

@@ -38,7 +38,7 @@ Friend Class cls_Collegamento
     End Sub
 
     ' la scheda risponde sul flusso in un thread a parte, finché il flusso resta aperto
-    Public Shared Sub AvviaScheda(flusso As Stream, fRisposta As Func(Of Byte, Byte()))
+    Public Shared Function AvviaScheda(flusso As Stream, fRisposta As Func(Of Byte, Byte())) As Thread
         Dim thrScheda As New Thread(Sub()
                                         Try
                                             Programma.Servi(flusso, flusso, fRisposta)
@@ -46,7 +46,8 @@ Friend Class cls_Collegamento
                                         End Try
                                     End Sub) With {.IsBackground = True}
         thrScheda.Start()
-    End Sub
+        Return thrScheda
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Comm.Close()
